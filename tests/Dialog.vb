@@ -1,7 +1,4 @@
-Imports System.Collections.Generic
-Imports System.Reflection
-
-' Forms made on one thread at a time: Mono's font code crashes otherwise.
+' Tests that make forms must not run in parallel: Mono's font code crashes otherwise.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ' Steps the tests share: the dialog's registry key, its boxes, and the message boxes it shows.

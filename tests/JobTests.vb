@@ -111,7 +111,7 @@ Public Class JobTests
             For Each button In {"request_lock_button", "help_button"}
                 Assert.Throws(Of ComponentModel.Win32Exception)(Sub() CType(dialog.Controls(button), Button).PerformClick())
             Next
-            Dim helpClicked = GetType(Form).GetMethod("OnHelpButtonClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Dim helpClicked = GetType(Form).GetMethod("OnHelpButtonClicked", BindingFlags.NonPublic Or BindingFlags.Instance)
             Dim failure As Exception = Nothing
             Dim shown = Boxes(Sub() failure = Record.Exception(Sub() helpClicked.Invoke(dialog, {New ComponentModel.CancelEventArgs()})))
             Assert.Equal({": License Manager Build Date :(LM=03/06/23)"}, shown)
