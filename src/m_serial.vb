@@ -1078,7 +1078,7 @@ err_trap:
     End Function
 
     Public Function m_cp_cloud_lock_registry_read_write_lock_type(ltyp As String, llock_type As String) As String
-        '************************************************************100%
+        '************************************************************
         '*   Purpose:  Reads / writes the type of lock a user has to the registery
         '***********************************************************************************************
         Dim registry_key As String = "LockType"
@@ -1100,7 +1100,7 @@ err_trap:
     End Function
 
     Public Function m_cp_cloud_lock_registry_read_write_lock_number(ltyp As String, llock_number As String) As String
-        '*****************************************************************100%
+        '*****************************************************************
         ' *   Purpose: Reads / writes the Cloud Lock Number to the registry
         '--------------------------------------------------------------------------------------------------------
         Dim registry_key As String = "CloudLockNumber"
@@ -1553,7 +1553,7 @@ err_trap:
     End Sub
 
     Public Function m_cp_email_remove_naughty(lemail As String) As String
-        '************************************************************100%
+        '************************************************************
         '*  Purpose:  Removes illegal characters, tabs and crlfs from the inputted email.
         '***************************************************************************
         Dim retval As String = lemail
