@@ -1557,10 +1557,10 @@ err_trap:
         '*  Purpose:  Removes illegal characters, tabs and crlfs from the inputted email.
         '***************************************************************************
         Dim retval As String = lemail
-        Dim leading_trailing_spaces() As Char = {" ", "?", "!", "#", "$", "%", "&", "'", "*", "/", "=", "\", "^", "`", "{", "|", "}", "~", "<", ">",
-                                                 ":", ";", "[", "]", "(", ")"}
+        Dim illegal_characters() As Char = {" ", "?", "!", "#", "$", "%", "&", "'", "*", "/", "=", "\", "^", "`", "{", "|", "}", "~", "<", ">",
+                                            ":", ";", "[", "]", "(", ")"}
 
-        For Each char_itm As Char In leading_trailing_spaces
+        For Each char_itm As Char In illegal_characters
             retval = retval.Replace(char_itm, "")
         Next
 
