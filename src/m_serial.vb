@@ -1854,9 +1854,9 @@ err_trap:
         ' Prompt
         '-------------------
 
-        Dim local_prom As String = "AlriFen Error"
-        Dim local_buttons As String = vbOKOnly + vbCritical
-        MsgBox("Error E" & lerrno & " " & lprom, local_buttons, local_prom)
+        Dim local_title As String = "AlriFen Error"
+        Dim local_buttons As MsgBoxStyle = vbOKOnly + vbCritical
+        MsgBox("Error E" & lerrno & " " & lprom, local_buttons, local_title)
 
         Return "ok"
     End Function
