@@ -2048,7 +2048,7 @@ err_trap:
         ' If the date returned is only one digit then return a string as 01, 02, 01,06
         '-----------------------------------------------------------------------------
         If CInt(local_string) < 10 Then
-            local_string = "0" & CStr(local_string)
+            local_string = "0" & local_string
         End If
 
         Return local_string
